@@ -1,0 +1,96 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text
+Imports GTAPIASM
+Imports VBSIPServerApp
+
+''' <summary>Jobs 1-8: the window, the server's start and stop, and SIP calls in and out.</summary>
+Public Class CallTests
+    <Fact>
+    Public Sub StartsWithTheTypesListedAndEachTypeEnablesItsFields()
+        Dim f As New VBSIPServerAppMainForm
+        f.Show()
+        Dim types As ComboBox = CType(f.Controls.Find("cbxApplicationType", True)(0), ComboBox)
+        Dim enabled As Func(Of String, Boolean) = Function(name) f.Controls.Find(name, True)(0).Enabled
+        Assert.Equal(10, types.Items.Count)
+        Assert.Equal("Play Sound", types.Text)
+        Assert.True(enabled("btnBrowse") AndAlso enabled("dtmfTermStr"))
+        types.SelectedIndex = 5
+        Assert.True(enabled("editSoundFile") AndAlso Not enabled("btnBrowse") AndAlso Not enabled("dtmfTimeout"))
+        types.SelectedIndex = 2
+        Assert.False(enabled("editSoundFile"))
+        CType(f.Controls.Find("btnExit", True)(0), Button).PerformClick()
+        Assert.True(f.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub StartAnswersCallsAndStopEndsThemAndGivesTheControlsBack()
+        Using s As New Session(2)
+            Assert.True(s.Ctl("btnDial1").Enabled AndAlso Not s.Ctl("btnExit").Enabled)
+            Assert.True(s.WaitFor(Function() s.Status(1) = "reg1: NotConfigured "))
+            s.DialIn(0)
+            Assert.True(s.WaitFor(Function() s.Far.Has(GTAPIEventType.Connected) AndAlso s.Status(1) = "Connected"))
+            s.Click("btnSIPStop")
+            Assert.True(s.WaitFor(Function() s.Far.Has(GTAPIEventType.Disconnected)))
+            Assert.Equal("IDLE", s.Status(1))
+            Assert.True(s.Ctl("btnSIPStart").Enabled AndAlso s.Ctl("btnExit").Enabled AndAlso Not s.Ctl("btnDial1").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RegistersReg1AtTheRegistrarOfTheIni()
+        Dim ini As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GTSIPServerApp.ini"))
+        Using registrar As New UdpClient(New IPEndPoint(IPAddress.Loopback, 5090))
+            File.WriteAllText("c:\GTSIPServerApp.ini", ini.Replace("gtsrv.sip.reg1.server=", "gtsrv.sip.reg1.server=127.0.0.1:5090"))
+            Try
+                Using s As New Session(2)
+                    Dim from As New IPEndPoint(IPAddress.Any, 0)
+                    Dim lines As String() = Encoding.ASCII.GetString(registrar.Receive(from)).Split({vbCrLf}, StringSplitOptions.None)
+                    Assert.StartsWith("REGISTER sip:127.0.0.1:5060 ", lines(0))
+                    Dim ok As Byte() = Encoding.ASCII.GetBytes("SIP/2.0 200 OK" & vbCrLf & String.Join(vbCrLf, lines.Where(Function(l) l.StartsWith("Via") OrElse l.StartsWith("From") OrElse l.StartsWith("To") OrElse l.StartsWith("Call-ID") OrElse l.StartsWith("CSeq"))) & vbCrLf & vbCrLf)
+                    registrar.Send(ok, ok.Length, from)
+                    Assert.True(s.WaitFor(Function() s.Status(1) = "reg1: Registered 127.0.0.1:5090"))
+                End Using
+            Finally
+                File.Delete("c:\GTSIPServerApp.ini")
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HundredOnChan1RingsIntoChan2AndTheBusyButtonHangsUp()
+        Using s As New Session(2)
+            s.Ctl("tbSIPAddr1").Text = "100"
+            s.Click("btnDial1")
+            Assert.True(s.WaitFor(Function() s.Status(1) = "Connected" AndAlso s.Status(2) = "Connected"))
+            s.Click("btnDial1")
+            Assert.True(s.WaitFor(Function() s.Status(1) = "IDLE" AndAlso s.Status(2) = "IDLE"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EachAddressFormIsDialedAndABareNumberNeedsADomain()
+        Using s As New Session(2, 3)
+            s.Ctl("tbSIPAddr1").Text = "<sip:1@127.0.0.1:5070>"
+            s.Ctl("tbSIPAddr2").Text = "sip:2@127.0.0.1:5070"
+            s.Ctl("tbSIPAddr3").Text = "3@127.0.0.1:5070"
+            For chan As Integer = 1 To 3
+                s.Click("btnDial" & chan)
+            Next
+            Assert.True(s.WaitFor(Function() s.Far.Events.Where(Function(e) e.type = GTAPIEventType.Connected).Count() = 3))
+            s.Form.m_pEnv.CFG_SetValue("gtsrv.sip.reg1.domain", "")
+            s.Ctl("tbSIPAddr4").Text = "100"
+            s.Click("btnDial4")
+            Assert.Equal(0, s.Form.m_pEnv.GetChannel(3).ch_status)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARefusedCallShowsItsCode()
+        Using s As New Session(2, 0)
+            s.Ctl("tbSIPAddr1").Text = "1@127.0.0.1:5070"
+            s.Click("btnDial1")
+            Assert.True(s.WaitFor(Function() s.Status(1) = "Call failed: 486"))
+        End Using
+    End Sub
+End Class
