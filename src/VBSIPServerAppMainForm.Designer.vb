@@ -372,7 +372,7 @@ Partial Class VBSIPServerAppMainForm
         '
         Me.btnDial4.Location = New System.Drawing.Point(443, 84)
         Me.btnDial4.Name = "btnDial4"
-        Me.btnDial4.Size = New System.Drawing.Size(68, 19)
+        Me.btnDial4.Size = New System.Drawing.Size(68, 21)
         Me.btnDial4.TabIndex = 11
         Me.btnDial4.Text = "Dial"
         Me.btnDial4.UseVisualStyleBackColor = True
@@ -381,7 +381,7 @@ Partial Class VBSIPServerAppMainForm
         '
         Me.btnDial3.Location = New System.Drawing.Point(443, 62)
         Me.btnDial3.Name = "btnDial3"
-        Me.btnDial3.Size = New System.Drawing.Size(68, 19)
+        Me.btnDial3.Size = New System.Drawing.Size(68, 21)
         Me.btnDial3.TabIndex = 10
         Me.btnDial3.Text = "Dial"
         Me.btnDial3.UseVisualStyleBackColor = True
@@ -390,7 +390,7 @@ Partial Class VBSIPServerAppMainForm
         '
         Me.btnDial2.Location = New System.Drawing.Point(443, 40)
         Me.btnDial2.Name = "btnDial2"
-        Me.btnDial2.Size = New System.Drawing.Size(68, 19)
+        Me.btnDial2.Size = New System.Drawing.Size(68, 21)
         Me.btnDial2.TabIndex = 9
         Me.btnDial2.Text = "Dial"
         Me.btnDial2.UseVisualStyleBackColor = True
@@ -399,7 +399,7 @@ Partial Class VBSIPServerAppMainForm
         '
         Me.btnDial1.Location = New System.Drawing.Point(443, 18)
         Me.btnDial1.Name = "btnDial1"
-        Me.btnDial1.Size = New System.Drawing.Size(68, 19)
+        Me.btnDial1.Size = New System.Drawing.Size(68, 21)
         Me.btnDial1.TabIndex = 8
         Me.btnDial1.Text = "Dial"
         Me.btnDial1.UseVisualStyleBackColor = True
@@ -410,7 +410,7 @@ Partial Class VBSIPServerAppMainForm
         Me.Chan4Status.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.Chan4Status.Location = New System.Drawing.Point(62, 87)
         Me.Chan4Status.Name = "Chan4Status"
-        Me.Chan4Status.Size = New System.Drawing.Size(371, 13)
+        Me.Chan4Status.Size = New System.Drawing.Size(371, 18)
         Me.Chan4Status.TabIndex = 7
         Me.Chan4Status.Text = "IDLE"
         '
@@ -420,7 +420,7 @@ Partial Class VBSIPServerAppMainForm
         Me.Chan3Status.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.Chan3Status.Location = New System.Drawing.Point(62, 65)
         Me.Chan3Status.Name = "Chan3Status"
-        Me.Chan3Status.Size = New System.Drawing.Size(371, 13)
+        Me.Chan3Status.Size = New System.Drawing.Size(371, 18)
         Me.Chan3Status.TabIndex = 6
         Me.Chan3Status.Text = "IDLE"
         '
@@ -430,7 +430,7 @@ Partial Class VBSIPServerAppMainForm
         Me.Chan2Status.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.Chan2Status.Location = New System.Drawing.Point(62, 43)
         Me.Chan2Status.Name = "Chan2Status"
-        Me.Chan2Status.Size = New System.Drawing.Size(371, 13)
+        Me.Chan2Status.Size = New System.Drawing.Size(371, 18)
         Me.Chan2Status.TabIndex = 5
         Me.Chan2Status.Text = "IDLE"
         '
@@ -440,7 +440,7 @@ Partial Class VBSIPServerAppMainForm
         Me.Chan1Status.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.Chan1Status.Location = New System.Drawing.Point(62, 21)
         Me.Chan1Status.Name = "Chan1Status"
-        Me.Chan1Status.Size = New System.Drawing.Size(371, 13)
+        Me.Chan1Status.Size = New System.Drawing.Size(371, 18)
         Me.Chan1Status.TabIndex = 4
         Me.Chan1Status.Text = "IDLE"
         '
@@ -564,7 +564,7 @@ Partial Class VBSIPServerAppMainForm
         Me.Label13.Name = "Label13"
         Me.Label13.Size = New System.Drawing.Size(45, 13)
         Me.Label13.TabIndex = 1
-        Me.Label13.Text = "Timeout"
+        Me.Label13.Text = "Term Digits"
         '
         'Label12
         '

@@ -24,6 +24,32 @@ Public Class CallTests
     End Sub
 
     <Fact>
+    Public Sub BrowseFillsTheSoundFileFromTheOpenOrTheSaveDialog()
+        Dim f As New VBSIPServerAppMainForm
+        f.Show()
+        Dim existing As String = Wav("pick.wav", Tone(100))
+        Assert.Equal(existing, Browse(f, existing))
+        CType(f.Controls.Find("cbxApplicationType", True)(0), ComboBox).SelectedIndex = 1
+        Dim target As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".wav")
+        Assert.Equal(target, Browse(f, target))
+        f.Close()
+    End Sub
+
+    ''' <summary>Presses Browse and, in the dialog that opens, types the file name and accepts.</summary>
+    Private Shared Function Browse(ByVal f As Form, ByVal file As String) As String
+        Dim t As New Timer With {.Interval = 300}
+        AddHandler t.Tick, Sub()
+                               t.Stop()
+                               Dim dialog As Form = Application.OpenForms(1)
+                               dialog.Controls.OfType(Of ComboBox)().ElementAt(1).Text = file
+                               CType(dialog.AcceptButton, Button).PerformClick()
+                           End Sub
+        t.Start()
+        CType(f.Controls.Find("btnBrowse", True)(0), Button).PerformClick()
+        Return f.Controls.Find("editSoundFile", True)(0).Text
+    End Function
+
+    <Fact>
     Public Sub StartAnswersCallsAndStopEndsThemAndGivesTheControlsBack()
         Using s As New Session(2)
             Assert.True(s.Ctl("btnDial1").Enabled AndAlso Not s.Ctl("btnExit").Enabled)
