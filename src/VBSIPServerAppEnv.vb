@@ -42,7 +42,7 @@ Public Class VBSIPServerAppEnv
                     Send_HangUp(partner, 0, "")
                 End If
             Case GTAPIEventType.RegStatus
-                Log(ch, "reg" & (ch + 1) & ": " & CType(ev.code, GTAPIRegState).ToString() & " " & ev.text)
+                Log(ch, ("reg" & (ch + 1) & ": " & CType(ev.code, GTAPIRegState).ToString() & " " & ev.text).TrimEnd())
             Case GTAPIEventType.PlayStarted
                 Log(ch, "Playing " & ev.text)
             Case GTAPIEventType.PlayDone, GTAPIEventType.RecordDone

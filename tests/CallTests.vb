@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
 Imports GTAPIASM
 Imports VBSIPServerApp
 
@@ -53,7 +50,7 @@ Public Class CallTests
     Public Sub StartAnswersCallsAndStopEndsThemAndGivesTheControlsBack()
         Using s As New Session(2)
             Assert.True(s.Ctl("btnDial1").Enabled AndAlso Not s.Ctl("btnExit").Enabled)
-            Assert.True(s.WaitFor(Function() s.Status(1) = "reg1: NotConfigured "))
+            Assert.True(s.WaitFor(Function() s.Status(1) = "reg1: NotConfigured"))
             s.DialIn(0)
             Assert.True(s.WaitFor(Function() s.Far.Has(GTAPIEventType.Connected) AndAlso s.Status(1) = "Connected"))
             s.Click("btnSIPStop")
@@ -63,23 +60,41 @@ Public Class CallTests
         End Using
     End Sub
 
+    ''' <summary>Answers the next SIP request that reaches a plain UDP peer with the status, and returns the request.</summary>
+    Private Shared Function Answer(ByVal peer As UdpClient, ByVal status As String) As String
+        Dim from As New IPEndPoint(IPAddress.Any, 0)
+        peer.Client.ReceiveTimeout = 5000
+        Dim request As String = Encoding.ASCII.GetString(peer.Receive(from))
+        Dim heads As IEnumerable(Of String) = request.Split({vbCrLf}, StringSplitOptions.None).Where(Function(l) {"Via:", "From:", "To:", "Call-ID:", "CSeq:"}.Any(Function(h) l.StartsWith(h)))
+        Dim reply As Byte() = Encoding.ASCII.GetBytes("SIP/2.0 " & status & vbCrLf & String.Join(vbCrLf, heads) & vbCrLf & vbCrLf)
+        peer.Send(reply, reply.Length, from)
+        Return request
+    End Function
+
     <Fact>
     Public Sub RegistersReg1AtTheRegistrarOfTheIni()
         Dim ini As String = File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GTSIPServerApp.ini"))
-        Using registrar As New UdpClient(New IPEndPoint(IPAddress.Loopback, 5090))
-            File.WriteAllText("c:\GTSIPServerApp.ini", ini.Replace("gtsrv.sip.reg1.server=", "gtsrv.sip.reg1.server=127.0.0.1:5090"))
-            Try
-                Using s As New Session(2)
-                    Dim from As New IPEndPoint(IPAddress.Any, 0)
-                    Dim lines As String() = Encoding.ASCII.GetString(registrar.Receive(from)).Split({vbCrLf}, StringSplitOptions.None)
-                    Assert.StartsWith("REGISTER sip:127.0.0.1:5060 ", lines(0))
-                    Dim ok As Byte() = Encoding.ASCII.GetBytes("SIP/2.0 200 OK" & vbCrLf & String.Join(vbCrLf, lines.Where(Function(l) l.StartsWith("Via") OrElse l.StartsWith("From") OrElse l.StartsWith("To") OrElse l.StartsWith("Call-ID") OrElse l.StartsWith("CSeq"))) & vbCrLf & vbCrLf)
-                    registrar.Send(ok, ok.Length, from)
-                    Assert.True(s.WaitFor(Function() s.Status(1) = "reg1: Registered 127.0.0.1:5090"))
-                End Using
-            Finally
-                File.Delete("c:\GTSIPServerApp.ini")
-            End Try
+        File.WriteAllText("c:\GTSIPServerApp.ini", ini.Replace("gtsrv.sip.reg1.server=", "gtsrv.sip.reg1.server=127.0.0.1:5090"))
+        Try
+            Using registrar As New UdpClient(New IPEndPoint(IPAddress.Loopback, 5090)), s As New Session(2)
+                Assert.StartsWith("REGISTER sip:127.0.0.1:5060 ", Answer(registrar, "200 OK"))
+                Assert.True(s.WaitFor(Function() s.Status(1) = "reg1: Registered 127.0.0.1:5090"))
+            End Using
+        Finally
+            File.Delete("c:\GTSIPServerApp.ini")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RingingIsShownAndHangingUpBeforeTheAnswerCancels()
+        Using peer As New UdpClient(New IPEndPoint(IPAddress.Loopback, 5090)), s As New Session(2)
+            s.Ctl("tbSIPAddr1").Text = "1@127.0.0.1:5090"
+            s.Click("btnDial1")
+            Answer(peer, "180 Ringing")
+            Assert.True(s.WaitFor(Function() s.Status(1) = "Ringing"))
+            s.Click("btnDial1")
+            Assert.StartsWith("CANCEL sip:1@127.0.0.1:5090 ", Answer(peer, "200 OK"))
+            Assert.True(s.WaitFor(Function() s.Status(1) = "IDLE"))
         End Using
     End Sub
 

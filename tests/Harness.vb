@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports GTAPIASM
 Imports VBSIPServerApp
 
@@ -46,7 +45,7 @@ Public Class Session
         Do Until cond() OrElse clock.ElapsedMilliseconds > ms
             Application.DoEvents()
             Far.ProcessGTAPIEvent()
-            Thread.Sleep(10)
+            Threading.Thread.Sleep(10)
         Loop
         Return cond()
     End Function
