@@ -100,23 +100,22 @@ Public Module Audio
     ''' <summary>An 8 kHz mono PCM 16-bit WAV file in the temp folder.</summary>
     Public Function Wav(ByVal name As String, ByVal samples As Short()) As String
         Dim file As String = Path.Combine(Path.GetTempPath(), name)
-        Using w As New BinaryWriter(IO.File.Create(file))
-            w.Write("RIFF".ToCharArray()) : w.Write(36 + 2 * samples.Length) : w.Write("WAVEfmt ".ToCharArray()) : w.Write(16)
-            w.Write(CShort(1)) : w.Write(CShort(1)) : w.Write(8000) : w.Write(16000) : w.Write(CShort(2)) : w.Write(CShort(16))
-            w.Write("data".ToCharArray()) : w.Write(2 * samples.Length)
-            For Each s As Short In samples
-                w.Write(s)
-            Next
+        Using w As New WaveFileWriter(file, New WaveFormat(8000, 16, 1))
+            w.WriteSamples(samples, 0, samples.Length)
         End Using
         Return file
     End Function
 
-    ''' <summary>The amplitude of one frequency over a whole WAV file written by the replacement.</summary>
+    ''' <summary>The amplitude of one frequency over a whole 8 kHz mono PCM 16-bit WAV file.</summary>
     Public Function Level(ByVal file As String, ByVal freq As Double) As Double
-        Dim b As Byte() = IO.File.ReadAllBytes(file)
-        Dim k As Double = 2 * Math.Cos(2 * Math.PI * freq / 8000), s1 As Double, s2 As Double, n As Integer = (b.Length - 44) \ 2
+        Dim b As Byte()
+        Using r As New WaveFileReader(file)
+            ReDim b(CInt(r.Length) - 1)
+            r.Read(b, 0, b.Length)
+        End Using
+        Dim k As Double = 2 * Math.Cos(2 * Math.PI * freq / 8000), s1 As Double, s2 As Double, n As Integer = b.Length \ 2
         For i As Integer = 0 To n - 1
-            Dim s0 As Double = BitConverter.ToInt16(b, 44 + 2 * i) + k * s1 - s2
+            Dim s0 As Double = BitConverter.ToInt16(b, 2 * i) + k * s1 - s2
             s2 = s1 : s1 = s0
         Next
         Return 2 * Math.Sqrt(s1 * s1 + s2 * s2 - k * s1 * s2) / Math.Max(n, 1)

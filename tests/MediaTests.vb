@@ -43,8 +43,9 @@ Public Class MediaTests
             Assert.True(s.WaitFor(Function() s.Status(1) = "IDLE"))
         End Using
         Dim b As Byte() = IO.File.ReadAllBytes(file)
-        Assert.Equal({b.Length - 8, 1, 1, 8000, 16, b.Length - 44}, {BitConverter.ToInt32(b, 4), BitConverter.ToInt16(b, 20), BitConverter.ToInt16(b, 22), BitConverter.ToInt32(b, 24), BitConverter.ToInt16(b, 34), BitConverter.ToInt32(b, 40)})
-        Assert.True(b.Length > 44 + 8000 AndAlso Level(file, 400) > 1000)
+        Dim data As Integer = Encoding.ASCII.GetString(b).IndexOf("data") + 8
+        Assert.Equal({b.Length - 8, 1, 1, 8000, 16, b.Length - data}, {BitConverter.ToInt32(b, 4), BitConverter.ToInt16(b, 20), BitConverter.ToInt16(b, 22), BitConverter.ToInt32(b, 24), BitConverter.ToInt16(b, 34), BitConverter.ToInt32(b, data - 4)})
+        Assert.True(b.Length > data + 8000 AndAlso Level(file, 400) > 1000)
     End Sub
 
     <Fact>
@@ -64,7 +65,7 @@ Public Class MediaTests
             Dim heard As String = CallIn(s, Tone(200), 1500)
             Assert.Matches("^(Playing [ab].wav|IDLE)$", s.Status(1))
             s.WaitFor(Function() s.Status(1) = "IDLE")
-            Assert.True(New FileInfo(heard).Length > 44 + 16000 * 1.2 AndAlso Level(heard, 400) > 2000)
+            Assert.True(New FileInfo(heard).Length > 46 + 16000 * 1.2 AndAlso Level(heard, 400) > 2000)
         End Using
     End Sub
 

@@ -62,7 +62,7 @@ Public Class GTAPIChan
     Friend source As Integer = -1, conf As Integer
     ''' <summary>0 none, 1 play, 2 record: the one that the DTMF rules and the timeout end.</summary>
     Friend mode As Integer, termStr, digits As String, maxDigits As Integer, deadline As DateTime
-    Friend play As Short(), playPos As Integer, folder As String = "", rec As FileStream
+    Friend play As Short(), playPos As Integer, folder As String = "", rec As WaveFileWriter
     Friend lastDigit As Char, digitFrames, loud, quiet, faxFrames As Integer, voice As Boolean
 End Class
 
@@ -216,8 +216,7 @@ Partial Public Class GTAPIEnv
             Dim c As GTAPIChan = m_chans(ch)
             StartMedia(c, 2, termStr, maxDigits, timeout)
             Try
-                c.rec = New FileStream(file, FileMode.Create)
-                c.rec.Write(New Byte(43) {}, 0, 44)
+                c.rec = New WaveFileWriter(file, New WaveFormat(8000, 16, 1))
             Catch ex As Exception
                 EndMedia(c, GTAPIReason.FileError)
             End Try
@@ -376,7 +375,7 @@ Partial Public Class GTAPIEnv
 
     Private Sub EndCall(ByVal c As GTAPIChan, ByVal type As GTAPIEventType, ByVal code As Integer)
         If c.mode <> 0 Then EndMedia(c, GTAPIReason.HangUp)
-        If c.rec IsNot Nothing Then CloseWav(c.rec)
+        If c.rec IsNot Nothing Then c.rec.Dispose()
         c.rec = Nothing : c.play = Nothing : c.folder = "" : c.cur = Nothing : c.inQ.Clear()
         c.ch_status = 0 : c.callId = "" : c.source = -1 : c.conf = 0 : c.voice = False
         Raise(type, c.index, code)

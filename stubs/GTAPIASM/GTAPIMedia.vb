@@ -1,5 +1,6 @@
 ' Stand-in for GTAPIASM, the outside SIP server SDK (see GTAPIEnv.vb): its media work. RTP in
-' and out on a 20 ms clock, G.711, WAV files, and the DTMF, voice activity and fax tone detectors.
+' and out on a 20 ms clock, G.711 and WAV files through NAudio, and the DTMF, voice activity and
+' fax tone detectors.
 
 Partial Public Class GTAPIEnv
     Private Shared ReadOnly Rows As Double() = {697, 770, 852, 941}, Cols As Double() = {1209, 1336, 1477, 1633}
@@ -12,7 +13,7 @@ Partial Public Class GTAPIEnv
 
     Private Sub EndMedia(ByVal c As GTAPIChan, ByVal reason As GTAPIReason)
         Dim type As GTAPIEventType = If(c.mode = 2, GTAPIEventType.RecordDone, GTAPIEventType.PlayDone)
-        If c.mode = 2 AndAlso c.rec IsNot Nothing Then CloseWav(c.rec) : c.rec = Nothing
+        If c.mode = 2 AndAlso c.rec IsNot Nothing Then c.rec.Dispose() : c.rec = Nothing
         If c.mode <> 2 Then c.play = Nothing : c.folder = ""
         c.mode = 0
         Raise(type, c.index, reason, c.digits)
@@ -51,9 +52,9 @@ Partial Public Class GTAPIEnv
         If m_rtpEvents Then Raise(GTAPIEventType.RtpPacket, c.index, 0, "", payload)
         Dim f(payload.Length - 1) As Short
         For i As Integer = 0 To f.Length - 1
-            f(i) = MuToLin(payload(i))
-            If c.rec IsNot Nothing Then c.rec.Write(BitConverter.GetBytes(f(i)), 0, 2)
+            f(i) = MuLawDecoder.MuLawToLinearSample(payload(i))
         Next
+        If c.rec IsNot Nothing Then c.rec.WriteSamples(f, 0, f.Length)
         If c.inQ.Count < 5 Then c.inQ.Enqueue(f)
         Detect(c, f)
     End Sub
@@ -157,7 +158,7 @@ Partial Public Class GTAPIEnv
         End If
         Dim payload(out.Length - 1) As Byte
         For i As Integer = 0 To out.Length - 1
-            payload(i) = LinToMu(out(i))
+            payload(i) = MuLawEncoder.LinearToMuLawSample(out(i))
         Next
         SendRtp(c, payload)
     End Sub
@@ -174,65 +175,20 @@ Partial Public Class GTAPIEnv
         c.rtp.Send(p, p.Length, c.rtpPeer)
     End Sub
 
-    Private Shared Function MuToLin(ByVal u As Byte) As Short
-        Dim x As Integer = (Not u) And &HFF
-        Dim t As Integer = (((x And &HF) << 3) + &H84) << ((x And &H70) >> 4)
-        Return CShort(If((x And &H80) <> 0, &H84 - t, t - &H84))
-    End Function
-
-    Private Shared Function LinToMu(ByVal s As Integer) As Byte
-        Dim sign As Integer = If(s < 0, &H80, 0)
-        s = Math.Min(Math.Abs(s), 32635) + &H84
-        Dim e As Integer = 7
-        Do While e > 0 AndAlso (s And (&H80 << e)) = 0
-            e -= 1
-        Loop
-        Return CByte((Not (sign Or (e << 4) Or ((s >> (e + 3)) And &HF))) And &HFF)
-    End Function
-
-    Private Shared Function ALawToLin(ByVal v As Byte) As Short
-        Dim a As Integer = v Xor &H55
-        Dim t As Integer = (a And &HF) << 4
-        Dim seg As Integer = (a And &H70) >> 4
-        t = If(seg = 0, t + 8, (t + &H108) << (seg - 1))
-        Return CShort(If((a And &H80) <> 0, t, -t))
-    End Function
-
-    ''' <summary>The samples of an 8 kHz mono WAV file: PCM 16-bit (format 1), A-law (6) or mu-law (7).</summary>
+    ''' <summary>The samples of an 8 kHz mono WAV file: PCM 16-bit, mu-law or A-law.</summary>
     Private Shared Function LoadWav(ByVal file As String) As Short()
-        Dim b As Byte() = IO.File.ReadAllBytes(file)
-        Dim fmt As Integer, pos As Integer = 12
-        Do While pos + 8 <= b.Length
-            Dim id As String = Encoding.ASCII.GetString(b, pos, 4), size As Integer = BitConverter.ToInt32(b, pos + 4)
-            If id = "fmt " Then
-                fmt = BitConverter.ToInt16(b, pos + 8)
-                If BitConverter.ToInt16(b, pos + 10) <> 1 OrElse BitConverter.ToInt32(b, pos + 12) <> 8000 OrElse
-                    (fmt = 1 AndAlso BitConverter.ToInt16(b, pos + 22) <> 16) Then Exit Do
-            ElseIf id = "data" AndAlso (fmt = 1 OrElse fmt = 6 OrElse fmt = 7) Then
-                size = Math.Min(size, b.Length - pos - 8)
-                Dim s(If(fmt = 1, size \ 2, size) - 1) As Short
-                For i As Integer = 0 To s.Length - 1
-                    s(i) = If(fmt = 1, BitConverter.ToInt16(b, pos + 8 + 2 * i), If(fmt = 7, MuToLin(b(pos + 8 + i)), ALawToLin(b(pos + 8 + i))))
-                Next
-                Return s
+        Using r As New WaveFileReader(file)
+            Dim w As WaveFormat = r.WaveFormat, b(CInt(r.Length) - 1) As Byte
+            r.Read(b, 0, b.Length)
+            Dim pcm As Boolean = w.Encoding = WaveFormatEncoding.Pcm AndAlso w.BitsPerSample = 16
+            If w.SampleRate <> 8000 OrElse w.Channels <> 1 OrElse Not (pcm OrElse w.Encoding = WaveFormatEncoding.MuLaw OrElse w.Encoding = WaveFormatEncoding.ALaw) Then
+                Throw New InvalidDataException(file & " is no 8 kHz mono PCM 16-bit, mu-law or A-law WAV file")
             End If
-            pos += 8 + size + (size And 1)
-        Loop
-        Throw New InvalidDataException(file & " is no 8 kHz mono PCM 16-bit, mu-law or A-law WAV file")
+            Dim s(If(pcm, b.Length \ 2, b.Length) - 1) As Short
+            For i As Integer = 0 To s.Length - 1
+                s(i) = If(pcm, BitConverter.ToInt16(b, 2 * i), If(w.Encoding = WaveFormatEncoding.MuLaw, MuLawDecoder.MuLawToLinearSample(b(i)), ALawDecoder.ALawToLinearSample(b(i))))
+            Next
+            Return s
+        End Using
     End Function
-
-    ''' <summary>Writes the 44-byte header of an 8 kHz mono PCM 16-bit WAV file before its samples, and closes it.</summary>
-    Private Shared Sub CloseWav(ByVal fs As FileStream)
-        Dim n As Integer = CInt(fs.Length) - 44
-        fs.Position = 0
-        Dim w As New BinaryWriter(fs)
-        w.Write(Encoding.ASCII.GetBytes("RIFF"))
-        w.Write(36 + n)
-        w.Write(Encoding.ASCII.GetBytes("WAVEfmt "))
-        w.Write(16)
-        w.Write(CShort(1)) : w.Write(CShort(1)) : w.Write(8000) : w.Write(16000) : w.Write(CShort(2)) : w.Write(CShort(16))
-        w.Write(Encoding.ASCII.GetBytes("data"))
-        w.Write(n)
-        w.Close()
-    End Sub
 End Class
