@@ -82,7 +82,7 @@ Public Class MediaTests
             s.Far.RecordFile(1, Path.Combine(Path.GetTempPath(), "b.wav"), "", 0, 0)
             s.DialIn(1)
             Assert.True(s.WaitFor(Function() s.Status(1) = "Waiting for a second call to bridge"))
-            Dim heard As String = CallIn(s, Tone(1000, 400))
+            CallIn(s, Tone(1000, 400))
             Assert.Equal("Bridged with Chan 1", s.Status(2))
             Assert.True(s.WaitFor(Function() s.Far.Has(GTAPIEventType.Disconnected, 1)))
             Assert.True(Level(Path.Combine(Path.GetTempPath(), "b.wav"), 400) > 1000)
