@@ -161,8 +161,6 @@ Public Class VBSIPServerAppMainForm
     ''' voice activity and 8 is RTP access.
     ''' </summary>
     Public Sub InitSIPServer(ByVal nCurSel As Integer)
-        Dim str As String = ""
-
         m_pEnv = New VBSIPServerAppEnv
         m_pEnv.m_nCurSel = nCurSel
         m_pEnv.m_pMainWnd = Me
