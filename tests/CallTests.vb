@@ -1,7 +1,7 @@
 Imports GTAPIASM
 Imports VBSIPServerApp
 
-''' <summary>Jobs 1-8: the window, the server's start and stop, and SIP calls in and out.</summary>
+''' <summary>The window, the server's start and stop, and SIP calls in and out.</summary>
 Public Class CallTests
     <Fact>
     Public Sub StartsWithTheTypesListedAndEachTypeEnablesItsFields()

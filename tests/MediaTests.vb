@@ -1,6 +1,6 @@
 Imports GTAPIASM
 
-''' <summary>Jobs 9-18: the application that runs on an answered call, heard and seen from a far end over real RTP.</summary>
+''' <summary>The application that runs on an answered call, heard and seen from a far end over real RTP.</summary>
 Public Class MediaTests
     ''' <summary>The far end dials in on channel 0, recording what it hears, playing a sound, and hanging up after it.</summary>
     Private Shared Function CallIn(ByVal s As Session, ByVal sound As Short(), Optional ByVal ms As Integer = 0) As String
