@@ -108,7 +108,7 @@ Partial Public Class GTAPIEnv
         If IO.File.Exists(file) Then
             For Each line As String In IO.File.ReadAllLines(file)
                 Dim key As String = line.Split("="c)(0).Trim()
-                If line.Contains("=") AndAlso Not m_cfg.ContainsKey(key) Then m_cfg(key) = line.Substring(line.IndexOf("="c) + 1).Trim()
+                If line.Contains("=") AndAlso Not line.StartsWith(";") AndAlso Not m_cfg.ContainsKey(key) Then m_cfg(key) = line.Substring(line.IndexOf("="c) + 1).Trim()
             Next
         End If
         m_ip = CFG_GetValue("gtsrv.sip.ip", "127.0.0.1")
