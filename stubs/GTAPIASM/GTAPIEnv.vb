@@ -361,8 +361,6 @@ Partial Public Class GTAPIEnv
             Case "BYE", "CANCEL"
                 Respond(lines, "200 OK", ep)
                 If ch IsNot Nothing Then EndCall(ch, GTAPIEventType.Disconnected, 0)
-            Case "OPTIONS"
-                Respond(lines, "200 OK", ep)
             Case Else
                 Respond(lines, "501 Not Implemented", ep)
         End Select
